@@ -40,4 +40,15 @@ Namespace My
             End Get
         End Property
     End Class
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+        
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.Film_navn_fix.My.MySettings
+            Get
+                Return Global.Film_navn_fix.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
