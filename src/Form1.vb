@@ -156,10 +156,10 @@ Public Class Form1
                     ' the bare name. Below, gammelping takes the extension with its dot, e.g.
                     ' ".avi", which is put back unchanged.
                     gammeltfilnavn = fil
-                    If InStr(gammeltfilnavn, "\") > 0 Then
+                    If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                         gammeltfilnavn = ReverseString(gammeltfilnavn)
-                        onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                        onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
 
                     gammelfil = onedotvekk
@@ -519,8 +519,8 @@ Public Class Form1
     Private Sub wrongnamefix(ByVal path As String)
         Dim mappe As String
         path = ReverseString(path)
-        If InStr(path, "\") > 0 Then
-            mappe = ReverseString(Mid(path, 1, InStr(path, "\") - 1))
+        If InStr(path, IO.Path.DirectorySeparatorChar) > 0 Then
+            mappe = ReverseString(Mid(path, 1, InStr(path, IO.Path.DirectorySeparatorChar) - 1))
         End If
         path = ReverseString(path)
         Dim gjøreddette As Boolean
@@ -539,10 +539,10 @@ Public Class Form1
                 Try
                     onedotvekk = fil
                     gammeltfilnavn = fil
-                    If InStr(gammeltfilnavn, "\") > 0 Then
+                    If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                         gammeltfilnavn = ReverseString(gammeltfilnavn)
-                        onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                        onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
 
                     gammelfil = onedotvekk
@@ -593,10 +593,10 @@ Public Class Form1
                         For Each fil In System.IO.Directory.GetFiles(mappen) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
                             onedotvekk = fil
                             gammeltfilnavn = fil
-                            If InStr(gammeltfilnavn, "\") > 0 Then
+                            If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                                 gammeltfilnavn = ReverseString(gammeltfilnavn)
-                                onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                                onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                             End If
 
                             gammelfil = onedotvekk
@@ -619,10 +619,10 @@ Public Class Form1
                             Dim fil As String
                             fil = ListBox1.Items(0)
                             gammeltfilnavn = ListBox1.Items(0)
-                            If InStr(gammeltfilnavn, "\") > 0 Then
+                            If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                                 gammeltfilnavn = ReverseString(gammeltfilnavn)
-                                fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                                fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                             End If
                             gammelfil = fil
                             gammelping = ""
@@ -633,7 +633,7 @@ Public Class Form1
                             End If
 
                             nyttfilnavn = mappe & "." & mappe2
-                            If Mid(nyttfilnavn, 1, 1) = "\" Then
+                            If Mid(nyttfilnavn, 1, 1) = IO.Path.DirectorySeparatorChar Then
                                 nyttfilnavn = Mid(nyttfilnavn, 2)
                             End If
 
@@ -686,10 +686,10 @@ Public Class Form1
 
             gammeltfilnavn = fil
             gammelfil = fil
-            If InStr(gammelfil, "\") > 0 Then
+            If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 gammelfil = ReverseString(gammelfil)
-                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             filending = gammeltfilnavn
@@ -715,10 +715,10 @@ Public Class Form1
 
             gammeltfilnavn = fil
             gammelfil = fil
-            If InStr(gammelfil, "\") > 0 Then
+            If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 gammelfil = ReverseString(gammelfil)
-                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             filending = gammeltfilnavn
@@ -758,8 +758,8 @@ Public Class Form1
         Try
             ListBox1.Items.Clear()
             path = ReverseString(path)
-            If InStr(path, "\") > 0 Then
-                mappe = ReverseString(Mid(path, 1, InStr(path, "\") - 1))
+            If InStr(path, IO.Path.DirectorySeparatorChar) > 0 Then
+                mappe = ReverseString(Mid(path, 1, InStr(path, IO.Path.DirectorySeparatorChar) - 1))
             End If
             path = ReverseString(path)
 
@@ -773,10 +773,10 @@ Public Class Form1
 
                     gammeltfilnavn = fil
                     gammelfil = fil
-                    If InStr(gammelfil, "\") > 0 Then
+                    If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                         gammelfil = ReverseString(gammelfil)
-                        gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                        gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                        gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                        gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
                     End If
 
                     filending = gammeltfilnavn
@@ -806,10 +806,10 @@ Public Class Form1
                 Dim gammelping As String
                 Dim gammelfil As String
                 gammeltfilnavn = ListBox1.Items(0)
-                If InStr(gammeltfilnavn, "\") > 0 Then
+                If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                     gammeltfilnavn = ReverseString(gammeltfilnavn)
-                    fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                    gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                    fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                    gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                 End If
                 gammelfil = fil
                 gammelping = ""
@@ -821,7 +821,7 @@ Public Class Form1
 
                 Dim nyttfilnavn As String
                 nyttfilnavn = mappe
-                If Mid(nyttfilnavn, 1, 1) = "\" Then
+                If Mid(nyttfilnavn, 1, 1) = IO.Path.DirectorySeparatorChar Then
                     nyttfilnavn = Mid(nyttfilnavn, 2)
                 End If
 
@@ -851,10 +851,10 @@ Public Class Form1
                     Dim filending As String
                     fil = ListBox1.Items(i - 1)
                     gammeltfilnavn = ListBox1.Items(i - 1)
-                    If InStr(gammeltfilnavn, "\") > 0 Then
+                    If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                         gammeltfilnavn = ReverseString(gammeltfilnavn)
-                        fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                        fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                        gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
                     gammelfil = fil
                     gammelping = ""
@@ -976,10 +976,10 @@ Public Class Form1
             ' winrarsti becomes the file name and winrarfil the folder with a trailing backslash.
             ' The split on the dot below only joins the same name back, so winrarfile ends as, for
             ' example, "WinRAR.exe".
-            If InStr(winrarfil, "\") > 0 Then
+            If InStr(winrarfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 winrarfil = ReverseString(winrarfil)
-                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, "\") - 1))
-                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, "\")))
+                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, IO.Path.DirectorySeparatorChar) - 1))
+                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             Dim onedotvekk As String
@@ -996,7 +996,7 @@ Public Class Form1
             ' directory of that drive. Any other folder loses it.
             If Len(winrarfil) <> 3 Then
                 winrarfil = ReverseString(winrarfil)
-                If Mid(winrarfil, 1, 1) = "\" Then
+                If Mid(winrarfil, 1, 1) = IO.Path.DirectorySeparatorChar Then
                     winrarfil = Mid(winrarfil, 2)
                 End If
                 winrarfil = ReverseString(winrarfil)
@@ -1080,10 +1080,10 @@ Public Class Form1
 
             gammeltfilnavn = fil
             gammelfil = fil
-            If InStr(gammeltfilnavn, "\") > 0 Then
+            If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                 gammeltfilnavn = ReverseString(gammeltfilnavn)
-                gammelfil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+                gammelfil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+                gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
             End If
             filending = gammelfil
             gammelping = ""
@@ -1106,7 +1106,7 @@ Public Class Form1
             End If
 
             If filnavn <> "" Then
-                If Mid(filnavn, 1, 1) = "\" Then
+                If Mid(filnavn, 1, 1) = IO.Path.DirectorySeparatorChar Then
                     filnavn = Mid(filnavn, 2)
                 End If
 
@@ -1114,10 +1114,10 @@ Public Class Form1
                     If fil2 <> fil Then
                         gammeltfilnavn2 = fil2
                         gammelfil2 = fil2
-                        If InStr(gammeltfilnavn2, "\") > 0 Then
+                        If InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) > 0 Then
                             gammeltfilnavn2 = ReverseString(gammeltfilnavn2)
-                            gammelfil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, "\") - 1))
-                            gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, "\")))
+                            gammelfil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) - 1))
+                            gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar)))
                         End If
                         filending2 = gammelfil2
                         gammelping2 = ""
@@ -1215,10 +1215,10 @@ Public Class Form1
 
             gammeltfilnavn = fil
             gammelfil = fil
-            If InStr(gammelfil, "\") > 0 Then
+            If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 gammelfil = ReverseString(gammelfil)
-                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             filending = gammeltfilnavn
@@ -1281,10 +1281,10 @@ Public Class Form1
 
             gammeltfilnavn = fil
             gammelfil = fil
-            If InStr(gammelfil, "\") > 0 Then
+            If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 gammelfil = ReverseString(gammelfil)
-                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             filending = gammeltfilnavn
@@ -1303,10 +1303,10 @@ Public Class Form1
                     Dim gammelfil2 As String
                     fil2 = ListBox1.Items(i - 1)
                     gammeltfilnavn2 = ListBox1.Items(i - 1)
-                    If InStr(gammeltfilnavn2, "\") > 0 Then
+                    If InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) > 0 Then
                         gammeltfilnavn2 = ReverseString(gammeltfilnavn2)
-                        fil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, "\") - 1))
-                        gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, "\")))
+                        fil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) - 1))
+                        gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar)))
                     End If
                     gammelfil2 = fil2
                     gammelping2 = ""
@@ -1347,8 +1347,8 @@ Public Class Form1
         End If
         Dim nypath As String
         nypath = ReverseString(FolderBrowserDialog1.SelectedPath)
-        If Mid(nypath, 1, 1) <> "\" Then
-            nypath = "\" & nypath
+        If Mid(nypath, 1, 1) <> IO.Path.DirectorySeparatorChar Then
+            nypath = IO.Path.DirectorySeparatorChar & nypath
         End If
         nypath = ReverseString(nypath)
         flyttfiler(Label2.Text, nypath)
@@ -1371,10 +1371,10 @@ Public Class Form1
                 Dim ordet As String
                 gammeltfilnavn = fil
                 gammelfil = fil
-                If InStr(gammelfil, "\") > 0 Then
+                If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
                     gammelfil = ReverseString(gammelfil)
-                    gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
-                    gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\")))
+                    gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
+                    gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
                 End If
                 filending = gammeltfilnavn
                 gammelping = ""
@@ -1395,9 +1395,9 @@ Public Class Form1
                         ' file to "0-9". Anything else throws, and the character itself names the
                         ' folder.
                         disse = Mid(gammeltfilnavn, 1, 1)
-                        ordet = nypath & "0-9\"
+                        ordet = nypath & "0-9" & IO.Path.DirectorySeparatorChar
                     Catch ex As Exception
-                        ordet = nypath & Mid(gammeltfilnavn, 1, 1) & "\"
+                        ordet = nypath & Mid(gammeltfilnavn, 1, 1) & IO.Path.DirectorySeparatorChar
                     End Try
 
                     Try
@@ -1460,12 +1460,12 @@ Public Class Form1
 
         gammeltfilnavn = fil
         gammelfil = fil
-        If InStr(gammelfil, "\") > 0 Then
+        If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
             gammelfil = ReverseString(gammelfil)
-            gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, "\") - 1))
+            gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
             ' Here +1 drops the backslash, so gammelfil is the folder without a trailing one, as
             ' passed to WinRAR as the target.
-            gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, "\") + 1))
+            gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar) + 1))
         End If
 
         filending = gammeltfilnavn
@@ -1631,8 +1631,8 @@ Public Class Form1
                         ' still holds the destination picked in Button6_Click. The trailing
                         ' backslash is added the same way as there.
                         nypath = ReverseString(FolderBrowserDialog1.SelectedPath)
-                        If Mid(nypath, 1, 1) <> "\" Then
-                            nypath = "\" & nypath
+                        If Mid(nypath, 1, 1) <> IO.Path.DirectorySeparatorChar Then
+                            nypath = IO.Path.DirectorySeparatorChar & nypath
                         End If
                         nypath = ReverseString(nypath)
                         ' In a full run the steps after joining happen here: duplicates, sorting,
@@ -1673,10 +1673,10 @@ Public Class Form1
         Dim onedotvekk As String
         onedotvekk = file
         gammeltfilnavn = file
-        If InStr(gammeltfilnavn, "\") > 0 Then
+        If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
             gammeltfilnavn = ReverseString(gammeltfilnavn)
-            onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, "\") - 1))
-            gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, "\")))
+            onedotvekk = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
+            gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
         End If
         Dim nyping As String
         Dim gammelfil As String
@@ -1777,8 +1777,8 @@ Public Class Form1
 
         tilleggsstring = My.Computer.FileSystem.CurrentDirectory
         tilleggsstring = ReverseString(tilleggsstring)
-        If Mid(tilleggsstring, 1, 1) <> "\" Then
-            tilleggsstring = "\" & tilleggsstring
+        If Mid(tilleggsstring, 1, 1) <> IO.Path.DirectorySeparatorChar Then
+            tilleggsstring = IO.Path.DirectorySeparatorChar & tilleggsstring
         End If
         tilleggsstring = ReverseString(tilleggsstring)
         If My.Computer.FileSystem.FileExists(tilleggsstring & "VirtualDub.exe") Then
@@ -1812,10 +1812,10 @@ Public Class Form1
             Dim winrarfil As String
             winrarsti = OpenFileDialog1.FileName
             winrarfil = OpenFileDialog1.FileName
-            If InStr(winrarfil, "\") > 0 Then
+            If InStr(winrarfil, IO.Path.DirectorySeparatorChar) > 0 Then
                 winrarfil = ReverseString(winrarfil)
-                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, "\") - 1))
-                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, "\")))
+                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, IO.Path.DirectorySeparatorChar) - 1))
+                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, IO.Path.DirectorySeparatorChar)))
             End If
 
             Dim onedotvekk As String
@@ -1830,7 +1830,7 @@ Public Class Form1
 
             If Len(winrarfil) <> 3 Then
                 winrarfil = ReverseString(winrarfil)
-                If Mid(winrarfil, 1, 1) = "\" Then
+                If Mid(winrarfil, 1, 1) = IO.Path.DirectorySeparatorChar Then
                     winrarfil = Mid(winrarfil, 2)
                 End If
                 winrarfil = ReverseString(winrarfil)
@@ -1856,8 +1856,8 @@ Public Class Form1
             Exit Sub
         End If
         nypath = ReverseString(FolderBrowserDialog1.SelectedPath)
-        If Mid(nypath, 1, 1) <> "\" Then
-            nypath = "\" & nypath
+        If Mid(nypath, 1, 1) <> IO.Path.DirectorySeparatorChar Then
+            nypath = IO.Path.DirectorySeparatorChar & nypath
         End If
         nypath = ReverseString(nypath)
 

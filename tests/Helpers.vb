@@ -10,7 +10,7 @@ Module Helpers
         Return GetType(Form1).GetMethod(navn, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, args)
     End Function
 
-    Function Felt(ByVal form As Form1, ByVal navn As String) As FieldInfo
+    Function Felt(ByVal navn As String) As FieldInfo
         Return GetType(Form1).GetField(navn, BindingFlags.NonPublic Or BindingFlags.Instance)
     End Function
 
