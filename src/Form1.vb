@@ -144,7 +144,7 @@ Public Class Form1
                 Dim gammelfil As String
                 Dim filending As String
                 Dim nyttfilnavn As String
-                Dim nyttnavn As String
+                Dim nyttnavn As String = ""
                 Dim onedot As String
                 Dim filnavn As String
                 Dim filnavnskilt() As String

@@ -4,9 +4,11 @@ Public Class KorrektNavnTests
     Sub KorrektNavnRenserNavnene()
         Dim rot As String = NyRot()
         Lag(Path.Combine(rot, "The.Matrix.1999.DVDRip.XviD-KLAXXON.avi"))
+        Lag(Path.Combine(rot, "rocky.iii.1982.dvdrip.avi"))
         Lag(Path.Combine(rot, "Some.Movie.2004", "CD1", "x.avi"))
         Kall(New Form1(), "rename", rot)
         Assert.True(File.Exists(Path.Combine(rot, "The Matrix.avi")))
+        Assert.True(File.Exists(Path.Combine(rot, "Rocky III.avi")))
         Assert.True(File.Exists(Path.Combine(rot, "Some.Movie.2004", "CD1", "Some Movie Part - 1.avi")))
     End Sub
 
