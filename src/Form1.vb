@@ -174,7 +174,7 @@ Public Class Form1
                     ' CheckBox2 is hidden and unchecked in the designer, so sample files are
                     ' deleted only if its state is set elsewhere.
                     If InStr(LCase(onedotvekk), "sample") > 0 And CheckBox2.Checked = True Then
-                        My.Computer.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         Continue For
                     End If
 
@@ -609,7 +609,7 @@ Public Class Form1
 
                             If UCase(onedotvekk) = "SAMPLE" Then
                                 If CheckBox2.Checked = True Then
-                                    My.Computer.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                                    FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                                 End If
                             ElseIf UCase(gammelping) = ".AVI" Then
                                 ListBox1.Items.Add(fil)
@@ -791,7 +791,7 @@ Public Class Form1
                     ' word anywhere in the name.
                     If UCase(gammeltfilnavn) = "SAMPLE" Then
                         If CheckBox2.Checked = True Then
-                            My.Computer.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                            FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         End If
                     ElseIf UCase(gammelping) = ".AVI" Then
                         ListBox1.Items.Add(fil)
@@ -1243,9 +1243,9 @@ Public Class Form1
             If filnavn <> "" Then
                 If My.Computer.FileSystem.FileExists(gammelfil & filnavn & gammelping) Then
                     If My.Computer.FileSystem.GetFileInfo(gammelfil & filnavn & gammelping).Length > My.Computer.FileSystem.GetFileInfo(fil).Length Then
-                        My.Computer.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                     Else
-                        My.Computer.FileSystem.DeleteFile(gammelfil & filnavn & gammelping, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(gammelfil & filnavn & gammelping, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         My.Computer.FileSystem.RenameFile(fil, filnavn & gammelping)
                     End If
                 Else
@@ -1318,9 +1318,9 @@ Public Class Form1
 
                     If gammeltfilnavn = fil2 And fil <> ListBox1.Items(i - 1) Then
                         If My.Computer.FileSystem.GetFileInfo(ListBox1.Items(i - 1)).Length >= My.Computer.FileSystem.GetFileInfo(fil).Length Then
-                            My.Computer.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                            FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         Else
-                            My.Computer.FileSystem.DeleteFile(ListBox1.Items(i - 1), FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                            FileIO.FileSystem.DeleteFile(ListBox1.Items(i - 1), FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         End If
                     End If
                 Next
@@ -1614,10 +1614,10 @@ Public Class Form1
                     ' MB. Then both parts go to the recycle bin; otherwise the output does and the
                     ' parts stay.
                     If My.Computer.FileSystem.GetFileInfo(nyfilpath).Length >= (My.Computer.FileSystem.GetFileInfo(filen).Length * 0.9) + (My.Computer.FileSystem.GetFileInfo(filen2).Length * 0.9) Then
-                        My.Computer.FileSystem.DeleteFile(filen, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
-                        My.Computer.FileSystem.DeleteFile(filen2, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(filen, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(filen2, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                     Else
-                        My.Computer.FileSystem.DeleteFile(nyfilpath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        FileIO.FileSystem.DeleteFile(nyfilpath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                     End If
 
                     If ListBox1.Items.Count > listindex + 1 Then
