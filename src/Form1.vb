@@ -179,20 +179,21 @@ Public Class Form1
                     End If
 
                     ' Leading groups such as "[GRP]" or "(2004)" and leading dots are cut off one
-                    ' after another until the name starts with something else.
+                    ' after another until the name starts with something else. A bracket that is
+                    ' never closed is cut off alone.
                     Do While Mid(onedotvekk, 1, 1) = "(" Or Mid(onedotvekk, 1, 1) = "[" Or Mid(onedotvekk, 1, 1) = "{" Or Mid(onedotvekk, 1, 1) = "." 'Fjerner starten av filnavnet fra start til ) ] eller }
 
 
                         If Mid(onedotvekk, 1, 1) = "(" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, ")") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, ")"), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "[" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "]") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "]"), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "{" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "}") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "}"), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "." Then
@@ -397,33 +398,34 @@ Public Class Form1
 
                     While Mid(onedotvekk, 1, 1) = "(" Or Mid(onedotvekk, 1, 1) = "[" Or Mid(onedotvekk, 1, 1) = "{"
                         If Mid(onedotvekk, 1, 1) = "(" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, ")") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, ")"), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "[" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "]") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "]"), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "{" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "}") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "}"), 1) + 1)
                         End If
                     End While
 
                     ' Trailing groups are cut on the reversed text, where they come first. ")tuC
-                    ' srotceriD( neilA" loses everything up to "(" and turns back into "Alien ".
+                    ' srotceriD( neilA" loses everything up to "(" and turns back into "Alien ". A
+                    ' bracket that was never opened is cut off alone.
                     onedotvekk = ReverseString(onedotvekk)
 
                     While Mid(onedotvekk, 1, 1) = ")" Or Mid(onedotvekk, 1, 1) = "]" Or Mid(onedotvekk, 1, 1) = "}"
                         If Mid(onedotvekk, 1, 1) = ")" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "(") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "("), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "]" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "[") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "["), 1) + 1)
                         End If
 
                         If Mid(onedotvekk, 1, 1) = "}" Then
-                            onedotvekk = Mid(onedotvekk, InStr(onedotvekk, "{") + 1)
+                            onedotvekk = Mid(onedotvekk, Math.Max(InStr(onedotvekk, "{"), 1) + 1)
                         End If
                     End While
 
@@ -433,7 +435,8 @@ Public Class Form1
                     ' Splitting on spaces gives empty pieces for double spaces. swesub returns
                     ' Nothing for those, which equals "", so runs of spaces collapse to one.
                     ' Pieces starting with a bracket are dropped the same way, and iiitest sets
-                    ' the case of each word kept.
+                    ' the case of each word kept. A season token such as "S01E05" is the last
+                    ' word kept.
                     filnavnskilt = onedotvekk.Split(" ")
                     For i = 1 To filnavnskilt.Length
                         Dim ordet As String
@@ -441,7 +444,7 @@ Public Class Form1
                         If ordet <> "" Then
                             nyttnavn = nyttnavn & " " & iiitest(filnavnskilt(i - 1))
                             If sesong(filnavnskilt(i - 1)) = True Then
-                                Exit Try
+                                Exit For
                             End If
                         End If
                     Next

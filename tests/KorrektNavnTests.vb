@@ -21,7 +21,10 @@ Public Class KorrektNavnTests
     <InlineData("1984.avi", "1984.avi")>
     <InlineData("the_big_sleep.avi", "The Big Sleep.avi")>
     <InlineData("the matrix-reloaded.avi", "The Matrix - Reloaded.avi")>
-    <InlineData("Lost.S01E05.Pilot.HDTV.avi", "Lost.S01E05.Pilot.HDTV.avi")>
+    <InlineData("Lost.S01E05.Pilot.HDTV.avi", "Lost S01e05.avi")>
+    <InlineData("(Movie.avi", "Movie.avi")>
+    <InlineData("Movie).avi", "Movie.avi")>
+    <InlineData("-(movie.avi", "Movie.avi")>
     <InlineData("Movie.2004.cd01.avi", "Movie Part - 1.avi")>
     <InlineData("Movie.2004.disc_2.avi", "Movie Part - 2.avi")>
     <InlineData("Movie CD1.avi", "Movie Cd1.avi")>
