@@ -1266,9 +1266,9 @@ Public Class Form1
 
     ''' <summary>
     ''' Finds .avi files with the same name, without extension, in different folders anywhere under
-    ''' the root. ListBox1 holds every .avi seen so far, and each new file is compared with all of
-    ''' them. The smaller copy is deleted, or the new file on equal sizes. Names containing "sample"
-    ''' are ignored.
+    ''' the root. ListBox1 holds every .avi kept so far, and each new file is compared with them
+    ''' until a name matches. The smaller copy is deleted and leaves the list, or the new file on
+    ''' equal sizes. Names containing "sample" are ignored.
     ''' </summary>
     Private Sub finndoble(ByVal path As String)
         On Error Resume Next
@@ -1324,10 +1324,12 @@ Public Class Form1
                             FileIO.FileSystem.DeleteFile(fil, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                         Else
                             FileIO.FileSystem.DeleteFile(ListBox1.Items(i - 1), FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                            ListBox1.Items.RemoveAt(i - 1)
                         End If
+                        Exit For
                     End If
                 Next
-                ListBox1.Items.Add(fil)
+                If My.Computer.FileSystem.FileExists(fil) Then ListBox1.Items.Add(fil)
             End If
         Next
 

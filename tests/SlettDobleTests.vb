@@ -20,6 +20,17 @@ Public Class SlettDobleTests
         Assert.False(File.Exists(Path.Combine(rot, "b", "Movie.avi")))
     End Sub
 
+    ''' <summary>Folders are walked after their files, so the copies are met in this order.</summary>
+    <Fact>
+    Sub TreKopierBeholderDenStørste()
+        Dim rot As String = NyRot()
+        Lag(Path.Combine(rot, "Movie.avi"), 1)
+        Lag(Path.Combine(rot, "a", "Movie.avi"), 1)
+        Lag(Path.Combine(rot, "a", "b", "Movie.avi"), 3)
+        SlettDoble(rot)
+        Assert.Equal({Path.Combine(rot, "a", "b", "Movie.avi")}, Directory.GetFiles(rot, "*.avi", SearchOption.AllDirectories))
+    End Sub
+
     <Fact>
     Sub LikeStørrelserOgSample()
         Dim rot As String = NyRot()
