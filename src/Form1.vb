@@ -1852,7 +1852,6 @@ Public Class Form1
             End If
             virtualdubpath = OpenFileDialog1.FileName
         End If
-        runall = True
         Dim nypath As String
         FolderBrowserDialog1.Description = "Velg en (tom) mappe du ønsker å sortere filmene dine i."
         ' Timer1_Tick reads this dialog's SelectedPath again to find the sort target, so no other
@@ -1860,6 +1859,7 @@ Public Class Form1
         If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.Cancel Then
             Exit Sub
         End If
+        runall = True
         nypath = ReverseString(FolderBrowserDialog1.SelectedPath)
         If Mid(nypath, 1, 1) <> IO.Path.DirectorySeparatorChar Then
             nypath = IO.Path.DirectorySeparatorChar & nypath

@@ -26,15 +26,17 @@ Module Helpers
     End Sub
 
     ''' <summary>
-    ''' Clicks the button named knapp in every dialog that opens over Form1, as a user would, until
-    ''' the returned timer is stopped.
+    ''' Clicks the buttons named knapper in the dialogs that open over Form1, as a user would: one
+    ''' dialog each in turn, and the last name in every dialog after, until the timer is stopped.
     ''' </summary>
-    Function Svar(ByVal knapp As String) As Timer
+    Function Svar(ByVal ParamArray knapper() As String) As Timer
         Dim t As New Timer With {.Interval = 200}
+        Dim neste As Integer = 0
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
                                    For Each c As Control In f.Controls
-                                       If Not TypeOf f Is Form1 AndAlso TypeOf c Is Button AndAlso c.Text = knapp Then
+                                       If Not TypeOf f Is Form1 AndAlso TypeOf c Is Button AndAlso c.Text = knapper(Math.Min(neste, knapper.Length - 1)) Then
+                                           neste += 1
                                            CType(c, Button).PerformClick()
                                            Exit Sub
                                        End If

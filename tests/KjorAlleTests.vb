@@ -23,4 +23,16 @@ Public Class KjørAlleTests
         Directory.Delete(mål, True)
     End Sub
 
+    ''' <summary>Cancel in the sort-folder dialog ends the full run, so a later join is not taken for one.</summary>
+    <Fact>
+    Sub AvbruttSorteringsmappeErIkkeFullKjøring()
+        Dim form As New Form1()
+        UnrarTests.BrukStub(form)
+        Felt("virtualdubpath").SetValue(form, "VirtualDub.exe")
+        Dim t As Timer = Svar("OK", "Cancel")
+        Kall(form, "Button6_Click", form.Button6, EventArgs.Empty)
+        t.Stop()
+        Assert.False(Felt("runall").GetValue(form))
+    End Sub
+
 End Class
