@@ -1490,6 +1490,7 @@ Public Class Form1
         Proc.StartInfo = ProcSI
         Proc.Start()
         Proc.WaitForExit()
+        Proc.Dispose()
     End Sub
 
     Dim timermode As Integer
