@@ -1732,9 +1732,19 @@ Public Class Form1
 
     ''' <summary>
     ''' SendKeys reads "(" and ")" as grouping characters, so each is wrapped in braces to be typed
-    ''' literally. "Movie (1).avi" becomes "Movie {(}1{)}.avi".
+    ''' literally. "Movie (1).avi" becomes "Movie {(}1{)}.avi". "+", "^", "%", "~", braces and square
+    ''' brackets mean keys of their own and are wrapped first, so "A+B" becomes "A{+}B".
     ''' </summary>
     Private Function sendkeyfix(ByVal tekst As String) As String
+        Dim tegnene As String = ""
+        For Each tegn As Char In tekst
+            If InStr("+^%~{}[]", tegn) > 0 Then
+                tegnene = tegnene & "{" & tegn & "}"
+            Else
+                tegnene = tegnene & tegn
+            End If
+        Next
+        tekst = tegnene
         If InStr(tekst, "(") > 0 Then
             Dim after As String
             Dim teksten() As String
