@@ -10,7 +10,7 @@ Public Class Form1
     Public Declare Function GetForegroundWindow Lib "user32" () As Int32
     Public Declare Function GetParent Lib "user32" (ByVal hwnd As Int32) As Int32
     Public Declare Function GetWindow Lib "user32" (ByVal hwnd As Int32, ByVal wCmd As Int32) As Int32
-    Public Declare Function GetWindowInteger Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As Int32, ByVal nIndex As Int32) As Int32
+    Public Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As Int32, ByVal nIndex As Int32) As Int32
     Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As Int32, ByVal lpString As String, ByVal cch As Int32) As Int32
     Public Declare Function IsIconic Lib "user32" (ByVal hwnd As Int32) As Int32
     Public Declare Function IsWindowVisible Lib "user32" (ByVal hwnd As Int32) As Int32
@@ -35,7 +35,7 @@ Public Class Form1
             If IsWindowVisible(hwnd) Then
                 If GetParent(hwnd) = 0 Then
                     Dim bTaskbarWindow As Boolean = GetWindow(hwnd, GW_OWNER) = 0
-                    Dim lWindowExStyle As Int32 = GetWindowInteger(hwnd, GWL_EXSTYLE)
+                    Dim lWindowExStyle As Int32 = GetWindowLong(hwnd, GWL_EXSTYLE)
                     If (((lWindowExStyle And WS_EX_TOOLWINDOW) = 0) And bTaskbarWindow) Or _
                        ((lWindowExStyle And WS_EX_APPWINDOW) And Not bTaskbarWindow) Then
                         ' GetWindowText copies at most 256 characters into this space-filled
