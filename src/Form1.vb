@@ -1448,8 +1448,8 @@ Public Class Form1
     ''' </summary>
     Private Sub unrar(ByVal fil As String)
         On Error Resume Next
-        Dim teller As String
-        teller = Label1.Text
+        Dim hermetegn As String
+        hermetegn = Label1.Text
 
         Dim Proc As New Process
         Dim ProcSI As New ProcessStartInfo
@@ -1482,10 +1482,10 @@ Public Class Form1
         End If
 
         ' Archives smaller than 10,000,000 bytes are not extracted.
-        If My.Computer.FileSystem.FileExists(gammelfil.ToString & gammeltfilnavn.ToString & ".avi") Or My.Computer.FileSystem.GetFileInfo(fil).Length < 10000000 Then
+        If My.Computer.FileSystem.FileExists(gammelfil & gammeltfilnavn & ".avi") Or My.Computer.FileSystem.GetFileInfo(fil).Length < 10000000 Then
             Exit Sub
         End If
-        ProcSI.Arguments = " x " & teller & fil.ToString & teller & " *.avi  " & teller & gammelfil.ToString & teller
+        ProcSI.Arguments = " x " & hermetegn & fil & hermetegn & " *.avi  " & hermetegn & gammelfil & hermetegn
 
         Proc.StartInfo = ProcSI
         Proc.Start()
