@@ -281,9 +281,9 @@ Public Class Form1
                     ' never cut, and a name such as "1984" keeps its title.
                     For i As Integer = 1 To Len(onedotvekk) - 4
                         Try
-                            Dim disse As Long
-                            disse = ReverseString(Mid(onedotvekk, i, 4))
-                            If disse > 1950 And disse < My.Computer.Clock.LocalTime.Year Then
+                            Dim årstall As Long
+                            årstall = ReverseString(Mid(onedotvekk, i, 4))
+                            If årstall > 1950 And årstall < My.Computer.Clock.LocalTime.Year Then
                                 onedotvekk = Mid(onedotvekk, (i + 4))
                                 Exit For
                             End If
@@ -1373,7 +1373,7 @@ Public Class Form1
                 Dim gammelping As String
                 Dim gammelfil As String
                 Dim filending As String
-                Dim ordet As String
+                Dim bokstavmappe As String
                 gammeltfilnavn = fil
                 gammelfil = fil
                 If InStr(gammelfil, IO.Path.DirectorySeparatorChar) > 0 Then
@@ -1393,20 +1393,20 @@ Public Class Form1
                 If LCase(gammelping) = ".avi" And Mid(gammeltfilnavn, 1, 1) <> "$" And InStr(LCase(gammeltfilnavn), "sample") < 1 Then
 
 
-                    ordet = ""
+                    bokstavmappe = ""
                     Try
-                        Dim disse As Integer
+                        Dim siffer As Integer
                         ' A first character that converts to an Integer, i.e. any digit, sends the
                         ' file to "0-9". Anything else throws, and the character itself names the
                         ' folder.
-                        disse = Mid(gammeltfilnavn, 1, 1)
-                        ordet = nypath & "0-9" & IO.Path.DirectorySeparatorChar
+                        siffer = Mid(gammeltfilnavn, 1, 1)
+                        bokstavmappe = nypath & "0-9" & IO.Path.DirectorySeparatorChar
                     Catch ex As Exception
-                        ordet = nypath & Mid(gammeltfilnavn, 1, 1) & IO.Path.DirectorySeparatorChar
+                        bokstavmappe = nypath & Mid(gammeltfilnavn, 1, 1) & IO.Path.DirectorySeparatorChar
                     End Try
 
                     Try
-                        My.Computer.FileSystem.MoveFile(fil, ordet & gammeltfilnavn & gammelping)
+                        My.Computer.FileSystem.MoveFile(fil, bokstavmappe & gammeltfilnavn & gammelping)
                     Catch ex As Exception
 
                     End Try
