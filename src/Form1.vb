@@ -976,17 +976,17 @@ Public Class Form1
             Dim winrarfil As String
             winrarsti = OpenFileDialog1.FileName
             winrarfil = OpenFileDialog1.FileName
-            ' winrarsti becomes the file name and winrarfil the folder with a trailing backslash.
+            ' winrarfil becomes the file name and winrarsti the folder with a trailing backslash.
             ' The split on the dot below only joins the same name back, so winrarfile ends as, for
             ' example, "WinRAR.exe".
-            If InStr(winrarfil, IO.Path.DirectorySeparatorChar) > 0 Then
-                winrarfil = ReverseString(winrarfil)
-                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, IO.Path.DirectorySeparatorChar) - 1))
-                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, IO.Path.DirectorySeparatorChar)))
+            If InStr(winrarsti, IO.Path.DirectorySeparatorChar) > 0 Then
+                winrarsti = ReverseString(winrarsti)
+                winrarfil = ReverseString(Mid(winrarsti, 1, InStr(winrarsti, IO.Path.DirectorySeparatorChar) - 1))
+                winrarsti = ReverseString(Mid(winrarsti, InStr(winrarsti, IO.Path.DirectorySeparatorChar)))
             End If
 
             Dim onedotvekk As String
-            onedotvekk = winrarsti
+            onedotvekk = winrarfil
             Dim nyttfilnavn As String
             nyttfilnavn = ""
             If InStr(onedotvekk, ".") > 0 Then
@@ -997,14 +997,14 @@ Public Class Form1
 
             ' A drive root such as "C:\" keeps its backslash, since "C:" alone names the current
             ' directory of that drive. Any other folder loses it.
-            If Len(winrarfil) <> 3 Then
-                winrarfil = ReverseString(winrarfil)
-                If Mid(winrarfil, 1, 1) = IO.Path.DirectorySeparatorChar Then
-                    winrarfil = Mid(winrarfil, 2)
+            If Len(winrarsti) <> 3 Then
+                winrarsti = ReverseString(winrarsti)
+                If Mid(winrarsti, 1, 1) = IO.Path.DirectorySeparatorChar Then
+                    winrarsti = Mid(winrarsti, 2)
                 End If
-                winrarfil = ReverseString(winrarfil)
+                winrarsti = ReverseString(winrarsti)
             End If
-            winrarfolder = winrarfil
+            winrarfolder = winrarsti
             winrarfile = onedotvekk & nyttfilnavn
         End If
 
@@ -1828,14 +1828,14 @@ Public Class Form1
             Dim winrarfil As String
             winrarsti = OpenFileDialog1.FileName
             winrarfil = OpenFileDialog1.FileName
-            If InStr(winrarfil, IO.Path.DirectorySeparatorChar) > 0 Then
-                winrarfil = ReverseString(winrarfil)
-                winrarsti = ReverseString(Mid(winrarfil, 1, InStr(winrarfil, IO.Path.DirectorySeparatorChar) - 1))
-                winrarfil = ReverseString(Mid(winrarfil, InStr(winrarfil, IO.Path.DirectorySeparatorChar)))
+            If InStr(winrarsti, IO.Path.DirectorySeparatorChar) > 0 Then
+                winrarsti = ReverseString(winrarsti)
+                winrarfil = ReverseString(Mid(winrarsti, 1, InStr(winrarsti, IO.Path.DirectorySeparatorChar) - 1))
+                winrarsti = ReverseString(Mid(winrarsti, InStr(winrarsti, IO.Path.DirectorySeparatorChar)))
             End If
 
             Dim onedotvekk As String
-            onedotvekk = winrarsti
+            onedotvekk = winrarfil
             Dim nyttfilnavn As String
             nyttfilnavn = ""
             If InStr(onedotvekk, ".") > 0 Then
@@ -1844,14 +1844,14 @@ Public Class Form1
                 onedotvekk = ReverseString(Mid(onedotvekk, InStr(onedotvekk, ".") + 1))
             End If
 
-            If Len(winrarfil) <> 3 Then
-                winrarfil = ReverseString(winrarfil)
-                If Mid(winrarfil, 1, 1) = IO.Path.DirectorySeparatorChar Then
-                    winrarfil = Mid(winrarfil, 2)
+            If Len(winrarsti) <> 3 Then
+                winrarsti = ReverseString(winrarsti)
+                If Mid(winrarsti, 1, 1) = IO.Path.DirectorySeparatorChar Then
+                    winrarsti = Mid(winrarsti, 2)
                 End If
-                winrarfil = ReverseString(winrarfil)
+                winrarsti = ReverseString(winrarsti)
             End If
-            winrarfolder = winrarfil
+            winrarfolder = winrarsti
             winrarfile = onedotvekk & nyttfilnavn
         End If
 
