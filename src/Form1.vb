@@ -138,15 +138,9 @@ Public Class Form1
 
         Try
             For Each fil In System.IO.Directory.GetFiles(path) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
-                Dim sti As String
                 Dim gammeltfilnavn As String
                 Dim gammelping As String
-                Dim gammelfil As String
-                Dim filending As String
-                Dim nyttfilnavn As String
                 Dim nyttnavn As String = ""
-                Dim onedot As String
-                Dim filnavn As String
                 Dim filnavnskilt() As String
                 Try
                     Dim onedotvekk As String
@@ -162,7 +156,6 @@ Public Class Form1
                         gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
 
-                    gammelfil = onedotvekk
                     gammelping = ""
                     If InStr(onedotvekk, ".") > 0 Then
                         onedotvekk = ReverseString(onedotvekk)
@@ -532,11 +525,8 @@ Public Class Form1
         antallavifiler = 0
         Try
             For Each fil In System.IO.Directory.GetFiles(path) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
-                Dim sti As String
                 Dim gammeltfilnavn As String
                 Dim gammelping As String
-                Dim gammelfil As String
-                Dim filending As String
                 Dim onedotvekk As String
 
                 Try
@@ -548,7 +538,6 @@ Public Class Form1
                         gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
 
-                    gammelfil = onedotvekk
                     gammelping = ""
                     If InStr(onedotvekk, ".") > 0 Then
                         onedotvekk = ReverseString(onedotvekk)
@@ -573,11 +562,8 @@ Public Class Form1
             End If
             For Each mappen In System.IO.Directory.GetDirectories(path) ' Gå gjennom undermappene til path. OBS ingen filter siden vi trenger å gå inn i alle undermappene
                 Dim mappe2 As String
-                Dim sti As String
                 Dim gammeltfilnavn As String
                 Dim gammelping As String
-                Dim gammelfil As String
-                Dim filending As String
                 Dim onedotvekk As String
                 Dim nyttfilnavn As String
 
@@ -602,7 +588,6 @@ Public Class Form1
                                 gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                             End If
 
-                            gammelfil = onedotvekk
                             gammelping = ""
                             If InStr(onedotvekk, ".") > 0 Then
                                 onedotvekk = ReverseString(onedotvekk)
@@ -627,7 +612,6 @@ Public Class Form1
                                 fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
                                 gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                             End If
-                            gammelfil = fil
                             gammelping = ""
                             If InStr(fil, ".") > 0 Then
                                 fil = ReverseString(fil)
@@ -680,12 +664,9 @@ Public Class Form1
         Dim filer As Integer
         filer = 0
         For Each fil In System.IO.Directory.GetFiles(path) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
-            Dim sti As String
             Dim gammeltfilnavn As String
             Dim gammelping As String
             Dim gammelfil As String
-            Dim filending As String
-            Dim nyttfilnavn As String
 
             gammeltfilnavn = fil
             gammelfil = fil
@@ -695,7 +676,6 @@ Public Class Form1
                 gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
-            filending = gammeltfilnavn
             gammelping = ""
             If InStr(gammeltfilnavn, ".") > 0 Then
                 gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -709,12 +689,9 @@ Public Class Form1
         Next
 
         For Each fil In System.IO.Directory.GetFiles(path) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
-            Dim sti As String
             Dim gammeltfilnavn As String
             Dim gammelping As String
             Dim gammelfil As String
-            Dim filending As String
-            Dim nyttfilnavn As String
 
             gammeltfilnavn = fil
             gammelfil = fil
@@ -724,7 +701,6 @@ Public Class Form1
                 gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
-            filending = gammeltfilnavn
             gammelping = ""
             If InStr(gammeltfilnavn, ".") > 0 Then
                 gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -768,11 +744,9 @@ Public Class Form1
 
             For Each fil In System.IO.Directory.GetFiles(path) ' Gå gjennom alle filene i denne mappen som hittil ikke har blitt behandlet
                 Try
-                    Dim sti As String
                     Dim gammeltfilnavn As String
                     Dim gammelping As String
                     Dim gammelfil As String
-                    Dim filending As String
 
                     gammeltfilnavn = fil
                     gammelfil = fil
@@ -782,7 +756,6 @@ Public Class Form1
                         gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
                     End If
 
-                    filending = gammeltfilnavn
                     gammelping = ""
                     If InStr(gammeltfilnavn, ".") > 0 Then
                         gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -807,14 +780,12 @@ Public Class Form1
                 fil = ListBox1.Items(0)
                 Dim gammeltfilnavn As String
                 Dim gammelping As String
-                Dim gammelfil As String
                 gammeltfilnavn = ListBox1.Items(0)
                 If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
                     gammeltfilnavn = ReverseString(gammeltfilnavn)
                     fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
                     gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                 End If
-                gammelfil = fil
                 gammelping = ""
                 If InStr(fil, ".") > 0 Then
                     fil = ReverseString(fil)
@@ -850,8 +821,6 @@ Public Class Form1
                     Dim fil As String
                     Dim gammeltfilnavn As String
                     Dim gammelping As String
-                    Dim gammelfil As String
-                    Dim filending As String
                     fil = ListBox1.Items(i - 1)
                     gammeltfilnavn = ListBox1.Items(i - 1)
                     If InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) > 0 Then
@@ -859,7 +828,6 @@ Public Class Form1
                         fil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
                         gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
                     End If
-                    gammelfil = fil
                     gammelping = ""
                     If InStr(fil, ".") > 0 Then
                         fil = ReverseString(fil)
@@ -1067,18 +1035,15 @@ Public Class Form1
     Private Sub listdelvise(ByVal path As String)
         On Error Resume Next
         For Each fil In System.IO.Directory.GetFiles(path)
-            Dim sti As String
             Dim gammeltfilnavn As String
             Dim gammelping As String
             Dim gammelfil As String
-            Dim filending As String
             Dim filnavn As String
             Dim filnavnet2 As String
             Dim filen2 As String
             Dim gammeltfilnavn2 As String
             Dim gammelping2 As String
             Dim gammelfil2 As String
-            Dim filending2 As String
             Dim filnavn2 As String
 
             gammeltfilnavn = fil
@@ -1088,7 +1053,6 @@ Public Class Form1
                 gammelfil = ReverseString(Mid(gammeltfilnavn, 1, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar) - 1))
                 gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
             End If
-            filending = gammelfil
             gammelping = ""
             If InStr(gammelfil, ".") > 0 Then
                 gammelfil = ReverseString(gammelfil)
@@ -1122,7 +1086,6 @@ Public Class Form1
                             gammelfil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) - 1))
                             gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar)))
                         End If
-                        filending2 = gammelfil2
                         gammelping2 = ""
                         If InStr(gammelfil2, ".") > 0 Then
                             gammelfil2 = ReverseString(gammelfil2)
@@ -1208,12 +1171,9 @@ Public Class Form1
 
         'Variabler
         For Each fil In System.IO.Directory.GetFiles(path)
-            Dim sti As String
             Dim gammeltfilnavn As String
             Dim gammelping As String
             Dim gammelfil As String
-            Dim filending As String
-            Dim nyttfilnavn As String
             Dim filnavn As String
 
             gammeltfilnavn = fil
@@ -1224,7 +1184,6 @@ Public Class Form1
                 gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
-            filending = gammeltfilnavn
             gammelping = ""
             If InStr(gammeltfilnavn, ".") > 0 Then
                 gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -1274,13 +1233,9 @@ Public Class Form1
         On Error Resume Next
 
         For Each fil In System.IO.Directory.GetFiles(path)
-            Dim sti As String
             Dim gammeltfilnavn As String
             Dim gammelping As String
             Dim gammelfil As String
-            Dim filending As String
-            Dim nyttfilnavn As String
-            Dim filnavn As String
 
             gammeltfilnavn = fil
             gammelfil = fil
@@ -1290,7 +1245,6 @@ Public Class Form1
                 gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
             End If
 
-            filending = gammeltfilnavn
             gammelping = ""
             If InStr(gammeltfilnavn, ".") > 0 Then
                 gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -1303,7 +1257,6 @@ Public Class Form1
                     Dim fil2 As String
                     Dim gammeltfilnavn2 As String
                     Dim gammelping2 As String
-                    Dim gammelfil2 As String
                     fil2 = ListBox1.Items(i - 1)
                     gammeltfilnavn2 = ListBox1.Items(i - 1)
                     If InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) > 0 Then
@@ -1311,7 +1264,6 @@ Public Class Form1
                         fil2 = ReverseString(Mid(gammeltfilnavn2, 1, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar) - 1))
                         gammeltfilnavn2 = ReverseString(Mid(gammeltfilnavn2, InStr(gammeltfilnavn2, IO.Path.DirectorySeparatorChar)))
                     End If
-                    gammelfil2 = fil2
                     gammelping2 = ""
                     If InStr(fil2, ".") > 0 Then
                         fil2 = ReverseString(fil2)
@@ -1368,11 +1320,9 @@ Public Class Form1
     Private Sub flyttfiler(ByVal path As String, ByVal nypath As String)
         Try
             For Each fil In System.IO.Directory.GetFiles(path)
-                Dim sti As String
                 Dim gammeltfilnavn As String
                 Dim gammelping As String
                 Dim gammelfil As String
-                Dim filending As String
                 Dim bokstavmappe As String
                 gammeltfilnavn = fil
                 gammelfil = fil
@@ -1381,7 +1331,6 @@ Public Class Form1
                     gammeltfilnavn = ReverseString(Mid(gammelfil, 1, InStr(gammelfil, IO.Path.DirectorySeparatorChar) - 1))
                     gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar)))
                 End If
-                filending = gammeltfilnavn
                 gammelping = ""
                 If InStr(gammeltfilnavn, ".") > 0 Then
                     gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -1460,8 +1409,6 @@ Public Class Form1
         Dim gammeltfilnavn As String
         Dim gammelping As String
         Dim gammelfil As String
-        Dim filending As String
-        Dim nyttfilnavn As String
 
         gammeltfilnavn = fil
         gammelfil = fil
@@ -1473,7 +1420,6 @@ Public Class Form1
             gammelfil = ReverseString(Mid(gammelfil, InStr(gammelfil, IO.Path.DirectorySeparatorChar) + 1))
         End If
 
-        filending = gammeltfilnavn
         gammelping = ""
         If InStr(gammeltfilnavn, ".") > 0 Then
             gammeltfilnavn = ReverseString(gammeltfilnavn)
@@ -1685,8 +1631,6 @@ Public Class Form1
             gammeltfilnavn = ReverseString(Mid(gammeltfilnavn, InStr(gammeltfilnavn, IO.Path.DirectorySeparatorChar)))
         End If
         Dim nyping As String
-        Dim gammelfil As String
-        gammelfil = onedotvekk
         nyping = ""
         If InStr(onedotvekk, ".") > 0 Then
             onedotvekk = ReverseString(onedotvekk)
